@@ -1,0 +1,65 @@
+Option Strict On
+Option Explicit On
+Imports System.IO
+
+Public Class WebClientTest
+    Private referenceFile As String
+    Private downloadFileName As String
+
+    Public Sub New()
+        ' The first ".." drops the exe file name and the second drops its folder. For example,
+        ' C:\p\bin\App.exe\..\..\TestPage1.htm becomes C:\p\TestPage1.htm.
+        referenceFile = Path.GetFullPath(Application.ExecutablePath & "\..\..\TestPage1.htm")
+        downloadFileName = "c:\inetpub\wwwroot\testpage1.htm"
+
+        ' File.Copy without overwrite throws if the target exists, so the old copy is deleted
+        ' first.
+        If File.Exists(downloadFileName) Then File.Delete(downloadFileName)
+        File.Copy(referenceFile, downloadFileName)
+    End Sub
+
+    Public Function DownloadFileAsString1() As Boolean
+        Dim testText As String
+        Dim refText As String
+
+        Dim sr As New StreamReader(Me.referenceFile)
+        refText = sr.ReadToEnd
+        sr.Close()
+
+        Dim t As New NetFrameworkWrappers.WebClientWrapper
+        testText = t.DownloadFileAsString(downloadFileName)
+
+        If testText <> refText Then Return False
+        Return True
+    End Function
+
+    Public Function DownloadFile1() As Boolean
+        Dim testText As String
+        Dim refText As String
+        Dim tmpFile As String
+        Dim sr As StreamReader
+
+        sr = New StreamReader(Me.referenceFile)
+        refText = sr.ReadToEnd
+        sr.Close()
+
+        Dim t As New NetFrameworkWrappers.WebClientWrapper
+
+        tmpFile = Application.UserAppDataPath & "\testpage1.htm"
+        t.DownloadFile(downloadFileName, tmpFile)
+
+        ' Here testText holds the reference file and refText holds the downloaded copy. The
+        ' comparison is the same either way.
+        sr = New StreamReader(Me.referenceFile)
+        testText = sr.ReadToEnd
+        sr.Close()
+
+        sr = New StreamReader(tmpFile)
+        refText = sr.ReadToEnd
+        sr.Close()
+
+        If testText <> refText Then Return False
+
+        Return True
+    End Function
+End Class
