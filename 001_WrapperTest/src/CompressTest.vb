@@ -33,7 +33,8 @@ Public Class CompressTest
         gfwt = New NetFrameworkWrappers.GZipFileWriterWrapper
         gfwt.Open(Me.gzipFileName)
         ' Substring drops the trailing vbNewLine (2 chars): the 16-char value becomes 14.
-        ' WriteLine adds the line break back, so ReadToEnd must equal writeValue.
+        ' WriteLine adds back the line break it writes, Environment.NewLine, so ReadToEnd must
+        ' equal writeValue with that break.
         gfwt.WriteLine(writeValue.Substring(0, writeValue.Length - 2))
         gfwt.Close()
 
@@ -42,7 +43,7 @@ Public Class CompressTest
         readValue = gfrt.ReadToEnd
         gfrt.Close()
 
-        Return (readValue = writeValue)
+        Return (readValue = writeValue.Replace(vbNewLine, Environment.NewLine))
     End Function
 
     Public Function ReadLine1() As Boolean

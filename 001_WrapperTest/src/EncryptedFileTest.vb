@@ -24,7 +24,7 @@ Public Class EncryptedFileTest
 
         ew = New NetFrameworkWrappers.EncryptedFileWriterWrapper
         ' Same as the gzip test: the line is written without its break, and reading it back with
-        ' the same password must return it with the break.
+        ' the same password must return it with the break that WriteLine writes.
         ew.Open(Me.fileName, Me.password, False, "")
         ew.WriteLine(writeValue.Substring(0, writeValue.Length - 2))
         ew.Close()
@@ -34,7 +34,7 @@ Public Class EncryptedFileTest
         readValue = er.ReadToEnd
         er.Close()
 
-        Return (readValue = writeValue)
+        Return (readValue = writeValue.Replace(vbNewLine, Environment.NewLine))
     End Function
 
     Public Function WriteWithPassword2() As Boolean
@@ -60,9 +60,9 @@ Public Class EncryptedFileTest
             ' Exceptions other than CryptographicException are not caught.
             result = CBool(er.ReadToEnd)
         Catch ex As CryptographicException
-            ' Only a message starting with "Bad Data" counts as a pass; any other wording leaves
-            ' result False.
-            If ex.Message.StartsWith("Bad Data") Then
+            ' Only a message starting with "Bad Data" (CryptoAPI) or "Bad PKCS7 padding" (Mono)
+            ' counts as a pass; any other wording leaves result False.
+            If ex.Message.StartsWith("Bad Data") OrElse ex.Message.StartsWith("Bad PKCS7 padding") Then
                 result = True
             End If
         End Try

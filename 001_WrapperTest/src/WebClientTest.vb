@@ -12,10 +12,10 @@ Public Class WebClientTest
         referenceFile = Path.GetFullPath(Application.ExecutablePath & "\..\..\TestPage1.htm")
         downloadFileName = "c:\inetpub\wwwroot\testpage1.htm"
 
-        ' File.Copy without overwrite throws if the target exists, so the old copy is deleted
-        ' first.
+        ' The old copy is replaced; File.Exists does not see a c:\ path on Mono, so the copy
+        ' overwrites it.
         If File.Exists(downloadFileName) Then File.Delete(downloadFileName)
-        File.Copy(referenceFile, downloadFileName)
+        File.Copy(referenceFile, downloadFileName, True)
     End Sub
 
     Public Function DownloadFileAsString1() As Boolean

@@ -20,6 +20,7 @@ Public Class EventLogWrapper
             i += 1
         Next
 
+        Array.Sort(names)
         Return names
 
     End Function

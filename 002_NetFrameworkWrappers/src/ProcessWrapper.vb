@@ -130,7 +130,12 @@ Public Class ProcessInfo
 
     ReadOnly Property ProcessName As String
         Get
-            Return m_Process.ProcessName
+            ' Returns "" for a process that exited before its name was read.
+            Try
+                Return m_Process.ProcessName
+            Catch
+            End Try
+            Return ""
         End Get
     End Property
 
