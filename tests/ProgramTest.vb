@@ -6,11 +6,20 @@ Public Class ProgramTest
     Public Sub TestButtonPassesEveryCheck()
         Using form As New WrapperTest.Form1()
             form.Show()
+            ' A second click must find nothing left open or in the way by the first.
+            CType(form.Controls("Button1"), Button).PerformClick()
             CType(form.Controls("Button1"), Button).PerformClick()
             Dim lines() As String = form.Controls("RichTextBox1").Text.Split(New Char() {ChrW(13), ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
-            Assert.Equal(22, lines.Length)
+            Assert.Equal(2 * 22, lines.Length)
             Assert.DoesNotContain(lines, Function(line) line.EndsWith("Failed"))
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordCheckLeavesTheFileFreeForTheNextCheck()
+        Dim checks As New WrapperTest.EncryptedFileTest()
+        Assert.True(checks.WriteWithPassword2())
+        Assert.True(checks.ReadLine1())
     End Sub
 
 End Class

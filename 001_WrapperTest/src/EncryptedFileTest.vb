@@ -67,7 +67,7 @@ Public Class EncryptedFileTest
             End If
         End Try
 
-        ew.Close()
+        er.Close()
 
         Return result
     End Function

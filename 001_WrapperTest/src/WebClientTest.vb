@@ -12,9 +12,7 @@ Public Class WebClientTest
         referenceFile = Path.GetFullPath(Application.ExecutablePath & "\..\..\TestPage1.htm")
         downloadFileName = "c:\inetpub\wwwroot\testpage1.htm"
 
-        ' The old copy is replaced; File.Exists does not see a c:\ path on Mono, so the copy
-        ' overwrites it.
-        If File.Exists(downloadFileName) Then File.Delete(downloadFileName)
+        ' Overwrites the copy left by an earlier run.
         File.Copy(referenceFile, downloadFileName, True)
     End Sub
 
