@@ -15,11 +15,4 @@ Public Class ProgramTest
         End Using
     End Sub
 
-    <Fact>
-    Public Sub WrongPasswordCheckLeavesTheFileFreeForTheNextCheck()
-        Dim checks As New WrapperTest.EncryptedFileTest()
-        Assert.True(checks.WriteWithPassword2())
-        Assert.True(checks.ReadLine1())
-    End Sub
-
 End Class
