@@ -9,6 +9,8 @@ Public Class WrapperTests
         Dim writer As New EncryptedFileWriterWrapper()
         writer.Open("encrypted.bin", "secret", False, "initvect")
         writer.WriteLine("first")
+        writer.Close()
+        writer.Open("encrypted.bin", "secret", True, "initvect")
         writer.Write("second")
         writer.Close()
 
@@ -63,6 +65,10 @@ Public Class WrapperTests
             output.PutNextEntry(New ZipEntry("..\outside.txt"))
         End Using
         Assert.Throws(Of IOException)(Sub() wrapper.UnzipFile("outside.zip"))
+
+        ' /dev/full refuses every write, as a full disk does, so only the closing writes fail.
+        Assert.Throws(Of IOException)(Sub() wrapper.ZipFile(Path.Combine(root, "top.txt"), "/dev/full"))
+        Assert.Throws(Of IOException)(Sub() wrapper.ZipFolder(root, "/dev/full"))
     End Sub
 
     <Fact>
@@ -82,6 +88,14 @@ Public Class WrapperTests
         Assert.Equal(3S, entries(0).Category)
 
         Assert.Throws(Of ArgumentException)(Sub() log.WriteEntry("wrapper tests", "a message", "Loud"))
+
+        ' A source registered to another log gets no second registration under Application.
+        Const applicationKey As String = "SYSTEM\CurrentControlSet\Services\Eventlog\Application\other source"
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKey(applicationKey, False)
+        log.CreateEventSource("other source", "other log")
+        log.WriteEntry("other source", "elsewhere")
+        log.Delete("other log")
+        Assert.Null(Microsoft.Win32.Registry.LocalMachine.OpenSubKey(applicationKey))
     End Sub
 
     <Fact>

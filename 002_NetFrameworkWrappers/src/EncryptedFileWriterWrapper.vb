@@ -32,9 +32,20 @@ Public Class EncryptedFileWriterWrapper
         Dim pwdGen As New PasswordDeriveBytes(password, Nothing)
         provider.Key = pwdGen.CryptDeriveKey("RC2", "SHA1", 128, IVbytes)
 
-        fs = New FileStream(fileName, CType(IIf(append, FileMode.Append, FileMode.Create), FileMode), FileAccess.Write)
+        ' A second cipher chain after the padded end of the first can't be read back as one, so
+        ' appending writes the old text again ahead of the new in a single chain.
+        Dim existing As String = ""
+        If append AndAlso File.Exists(fileName) Then
+            Dim er As New EncryptedFileReaderWrapper()
+            er.Open(fileName, password, IV)
+            existing = er.ReadToEnd()
+            er.Close()
+        End If
+
+        fs = New FileStream(fileName, FileMode.Create, FileAccess.Write)
         cs = New CryptoStream(fs, provider.CreateEncryptor(), CryptoStreamMode.Write)
         sw = New StreamWriter(cs)
+        sw.Write(existing)
 
     End Sub
 
@@ -51,6 +62,10 @@ Public Class EncryptedFileWriterWrapper
         If Not sw Is Nothing Then sw.Close()
         If Not cs Is Nothing Then cs.Close()
         If Not fs Is Nothing Then fs.Close()
+        ' Every close is tried; then a failure to write the last block reaches the caller.
+        Dim closeError As Exception = Err.GetException()
+        On Error GoTo 0
+        If Not closeError Is Nothing Then Throw closeError
 
     End Sub
 

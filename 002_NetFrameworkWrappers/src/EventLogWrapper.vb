@@ -81,13 +81,18 @@ Public Class EventLogWrapper
 
     Protected Sub VerifySourceRegistration(ByVal source As String)
 
+        ' A source registered to another log keeps that registration, and its entries go there.
+        Dim logName As String = EventLog.LogNameFromSourceName(source, ".")
+        If logName <> "" AndAlso logName <> "Application" Then Return
+
         Dim pRegKey, subKey As RegistryKey
         pRegKey = Registry.LocalMachine
         subKey = pRegKey.OpenSubKey("SYSTEM\CurrentControlSet\Services\Eventlog\Application\" & source, True)
         If subKey Is Nothing Then
             subKey = pRegKey.CreateSubKey("SYSTEM\CurrentControlSet\Services\Eventlog\Application\" & source)
         End If
-        subKey.SetValue("EventMessageFile", "C:\WINDOWS\Microsoft.NET\Framework\v1.1.4322\EventLogMessages.dll")
+        subKey.SetValue("EventMessageFile", IO.Path.Combine(Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "EventLogMessages.dll"))
+        subKey.Close()
 
     End Sub
 

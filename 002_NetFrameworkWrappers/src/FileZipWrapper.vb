@@ -15,6 +15,8 @@ Public Class FileZipWrapper
         Try
             dirStream = New ZipOutputStream(System.IO.File.Create(dest))
             ZipCurrent(dirStream, source, "")
+            ' A failure to write the central directory reaches the caller.
+            dirStream.Close()
         Finally
             Try
                 dirStream.Close()
@@ -48,8 +50,11 @@ Public Class FileZipWrapper
             ' Size and time are set before PutNextEntry so the entry header carries them.
             entry.Size = rawfile.Length
 
-            WriteFileData(output, input, entry)
-            input.Close()
+            Try
+                WriteFileData(output, input, entry)
+            Finally
+                input.Close()
+            End Try
         Next
 
         Dim dir As String
@@ -90,12 +95,15 @@ Public Class FileZipWrapper
 
         Dim input As FileStream = System.IO.File.OpenRead(source)
 
-        Dim output As ZipOutputStream = New ZipOutputStream(System.IO.File.Create(dest))
+        Dim output As ZipOutputStream
         Try
+            output = New ZipOutputStream(System.IO.File.Create(dest))
             WriteFileData(output, input, entry)
+            ' Closing output finishes the entry and writes the zip's central directory; a failure
+            ' here reaches the caller.
+            output.Close()
         Finally
             Try
-                ' Closing output finishes the entry and writes the zip's central directory.
                 output.Close()
             Catch
             End Try

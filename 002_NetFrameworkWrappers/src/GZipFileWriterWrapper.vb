@@ -35,8 +35,8 @@ Public Class GZipFileWriterWrapper
     End Sub
 
     Public Sub Close()
-        ' Errors are ignored so every close is tried; sw closes first so its buffered text is
-        ' compressed before the gzip trailer.
+        ' Every close is tried, and the last error then reaches the caller; sw closes first so its
+        ' buffered text is compressed before the gzip trailer.
         On Error Resume Next
         If sw IsNot Nothing Then
             sw.Close()
@@ -49,6 +49,9 @@ Public Class GZipFileWriterWrapper
         If fs IsNot Nothing Then
             fs.Close()
         End If
+        Dim closeError As Exception = Err.GetException()
+        On Error GoTo 0
+        If Not closeError Is Nothing Then Throw closeError
     End Sub
 
 End Class

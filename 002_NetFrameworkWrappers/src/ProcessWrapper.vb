@@ -119,7 +119,7 @@ Public Class ProcessInfo
                 Return CType(m_Process.PriorityClass, ProcessPriorityClass).ToString()
             Catch
             End Try
-            Return 32
+            Return ProcessPriorityClass.Normal.ToString()
         End Get
         Set(ByVal value As String)
             ' Parsing ignores case, so "high" works; a name outside ProcessPriorityClass throws

@@ -21,8 +21,12 @@ Public Class WebClientWrapper
         ' StreamReader uses a byte order mark if one is present and otherwise reads UTF-8,
         ' ignoring the charset the server declares.
         Dim sr As StreamReader = New StreamReader(w.OpenRead(url))
-        Dim result As String = sr.ReadToEnd()
-        sr.Close()
+        Dim result As String
+        Try
+            result = sr.ReadToEnd()
+        Finally
+            sr.Close()
+        End Try
         Return result
     End Function
 
