@@ -116,28 +116,28 @@ Public Class FileZipWrapper
 
     Public Sub UnzipFile(ByVal source As String, Optional ByVal dest As String = "")
         Dim unzipStream As ZipInputStream
-        Dim input As FileStream
+        Dim output As FileStream
 
         Try
             unzipStream = New ZipInputStream(System.IO.File.OpenRead(source))
             ' Only the first entry is extracted; any others are ignored.
             Dim entryIn As ZipEntry = unzipStream.GetNextEntry()
             Dim size As Integer
-            Dim d As String
+            Dim destPath As String
             If dest = "" Then
                 ' With no dest, the entry is written under the current directory at its stored
                 ' path, and its folders must already exist.
-                d = ResolveEntryPath(entryIn.Name)
+                destPath = ResolveEntryPath(entryIn.Name)
             Else
-                d = dest
+                destPath = dest
             End If
-            input = System.IO.File.Create(d)
+            output = System.IO.File.Create(destPath)
             Dim buff(8191) As Byte
 
             Do
                 size = unzipStream.Read(buff, 0, buff.Length)
                 If size > 0 Then
-                    input.Write(buff, 0, size)
+                    output.Write(buff, 0, size)
                 End If
             Loop Until size = 0
         Finally
@@ -146,7 +146,7 @@ Public Class FileZipWrapper
             Catch
             End Try
             Try
-                input.Close()
+                output.Close()
             Catch
             End Try
         End Try
