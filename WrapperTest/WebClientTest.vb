@@ -46,14 +46,12 @@ Public Class WebClientTest
         tmpFile = Application.UserAppDataPath & "\testpage1.htm"
         t.DownloadFile(downloadFileName, tmpFile)
 
-        ' Here testText holds the reference file and refText holds the downloaded copy. The
-        ' comparison is the same either way.
         sr = New StreamReader(Me.referenceFile)
-        testText = sr.ReadToEnd
+        refText = sr.ReadToEnd
         sr.Close()
 
         sr = New StreamReader(tmpFile)
-        refText = sr.ReadToEnd
+        testText = sr.ReadToEnd
         sr.Close()
 
         If testText <> refText Then Return False
