@@ -116,7 +116,7 @@ Public Class ProcessInfo
     Property PriorityClass As String
         Get
             Try 'fails sometimes for, i.e., notepad.exe
-                Return CType(m_Process.PriorityClass, ProcessPriorityClass).ToString()
+                Return m_Process.PriorityClass.ToString()
             Catch
             End Try
             Return ProcessPriorityClass.Normal.ToString()
