@@ -85,11 +85,10 @@ Public Class EventLogWrapper
         Dim logName As String = EventLog.LogNameFromSourceName(source, ".")
         If logName <> "" AndAlso logName <> "Application" Then Return
 
-        Dim pRegKey, subKey As RegistryKey
-        pRegKey = Registry.LocalMachine
-        subKey = pRegKey.OpenSubKey("SYSTEM\CurrentControlSet\Services\Eventlog\Application\" & source, True)
+        Dim subKey As RegistryKey
+        subKey = Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\Eventlog\Application\" & source, True)
         If subKey Is Nothing Then
-            subKey = pRegKey.CreateSubKey("SYSTEM\CurrentControlSet\Services\Eventlog\Application\" & source)
+            subKey = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Services\Eventlog\Application\" & source)
         End If
         subKey.SetValue("EventMessageFile", IO.Path.Combine(Runtime.InteropServices.RuntimeEnvironment.GetRuntimeDirectory(), "EventLogMessages.dll"))
         subKey.Close()

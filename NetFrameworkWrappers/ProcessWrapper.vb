@@ -24,8 +24,7 @@ Public Class ProcessWrapper
     ''' handles the document; the ProcessInfo then wraps Nothing.
     ''' </summary>
     Public Function Start(ByVal command As String) As ProcessInfo
-        Dim proc As Process = Process.Start(command)
-        Return New ProcessInfo(proc)
+        Return New ProcessInfo(Process.Start(command))
     End Function
 
 End Class

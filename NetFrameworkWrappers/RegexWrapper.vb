@@ -46,8 +46,7 @@ Public Class RegexWrapper
 
         Dim i As Integer
         For i = 0 To matchCol.Count - 1
-            Dim match As Match = matchCol(i)
-            results(i) = match.Groups(0).Value()
+            results(i) = matchCol(i).Groups(0).Value
         Next
 
         Return results

@@ -12,11 +12,10 @@ Public Class GuidTest
 
     Public Function Guid1() As Boolean
         Dim gw As New GuidWrapper
-        Dim tempGuid As String = gw.GuidValue
         ' Accepts only lowercase hex in groups of 8-4-4-4-12 with no braces; an uppercase or
         ' braced value fails.
         Dim re As New System.Text.RegularExpressions.Regex("^[a-f0-9]{8}-[a-f0-9]{4}-[a-f0-9]{4}-[a-f0-9]{4}-[a-f0-9]{12}$")
-        Return (re.IsMatch(tempGuid))
+        Return (re.IsMatch(gw.GuidValue))
     End Function
 
 End Class
