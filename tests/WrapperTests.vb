@@ -1,5 +1,5 @@
 ''' <summary>
-''' One test per library job, through the wrappers as a COM caller uses them. Files are written to
+''' Tests of the wrappers, called as a COM caller calls them. Files are written to
 ''' the working folder, WrapperTest's bin.
 ''' </summary>
 Public Class WrapperTests
